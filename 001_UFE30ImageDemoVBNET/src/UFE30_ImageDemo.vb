@@ -16,7 +16,7 @@ Partial Public Class UFE30_ImageDemo
 
     Private Sub UFE30_ImageDemo_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         ' Index 3 is the fourth item, "GENERAL*", which the click handlers map to
-        ' UFE_MODE.GENERAL.
+        ' UFE_MODE.UFE_MODE_GENERAL.
         cbMode.SelectedIndex = 3
     End Sub
 
@@ -54,7 +54,7 @@ Partial Public Class UFE30_ImageDemo
             ' Load image from the selected image file
             Result = UFExtractor.LoadImageFromBMPFile(OFDlg.FileName, Fmd, Width, Height)
 
-            If Result = UFE_STATUS.OK Then
+            If Result = UFE_STATUS.UFE_OK Then
 
                 tbxMessage.AppendText("UFExtractor LoadImageFromBMPFile: OK" + vbCrLf)
 
@@ -69,7 +69,7 @@ Partial Public Class UFE30_ImageDemo
             ' Extract template from the image
             Result = Extractor.Extract(Fmd, Width, Height, 500, Template, TemplateSize, FmdSize)
 
-            If Result <> UFE_STATUS.OK Then
+            If Result <> UFE_STATUS.UFE_OK Then
                 UFExtractor.GetErrorString(Result, m_strError)
                 tbxMessage.AppendText("UFExtractor Extract: " + m_strError + vbCrLf)
 
@@ -98,13 +98,13 @@ Partial Public Class UFE30_ImageDemo
         ' These indexes follow the order of cbMode's items in the designer. Reordering that list
         ' changes which mode is used.
         If cbMode.SelectedIndex = 0 Then
-            Extractor.Mode = UFE_MODE.SFR200
+            Extractor.Mode = UFE_MODE.UFE_MODE_SFR200
         ElseIf cbMode.SelectedIndex = 1 Then
-            Extractor.Mode = UFE_MODE.SFR300
+            Extractor.Mode = UFE_MODE.UFE_MODE_SFR300
         ElseIf cbMode.SelectedIndex = 2 Then
-            Extractor.Mode = UFE_MODE.SFR300v2
+            Extractor.Mode = UFE_MODE.UFE_MODE_SFR300v2
         ElseIf cbMode.SelectedIndex = 3 Then
-            Extractor.Mode = UFE_MODE.GENERAL
+            Extractor.Mode = UFE_MODE.UFE_MODE_GENERAL
         End If
 
         If ExtractTemplate(Extractor, Template, TemplateSize) Then
@@ -128,13 +128,13 @@ Partial Public Class UFE30_ImageDemo
         Extractor.UseSIF = False
 
         If cbMode.SelectedIndex = 0 Then
-            Extractor.Mode = UFE_MODE.SFR200
+            Extractor.Mode = UFE_MODE.UFE_MODE_SFR200
         ElseIf cbMode.SelectedIndex = 1 Then
-            Extractor.Mode = UFE_MODE.SFR300
+            Extractor.Mode = UFE_MODE.UFE_MODE_SFR300
         ElseIf cbMode.SelectedIndex = 2 Then
-            Extractor.Mode = UFE_MODE.SFR300v2
+            Extractor.Mode = UFE_MODE.UFE_MODE_SFR300v2
         ElseIf cbMode.SelectedIndex = 3 Then
-            Extractor.Mode = UFE_MODE.GENERAL
+            Extractor.Mode = UFE_MODE.UFE_MODE_GENERAL
         End If
 
         Matcher = New UFMatcher
@@ -157,7 +157,7 @@ Partial Public Class UFE30_ImageDemo
 
         Result = Matcher.Verify(Template1, Template1Size, Template2, Template2Size, IsMatched)
         ' IsMatched is read only when Verify returned OK.
-        If Result <> UFM_STATUS.OK Then
+        If Result <> UFM_STATUS.UFM_OK Then
             UFMatcher.GetErrorString(Result, m_strError)
             tbxMessage.AppendText("UFMatcher Verify: " + m_strError + vbCrLf)
         ElseIf IsMatched = True Then
