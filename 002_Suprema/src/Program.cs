@@ -1,0 +1,14 @@
+namespace Suprema
+{
+	using System;
+	using System.Windows.Forms;
+
+	static class Program
+	{
+		[STAThread]
+		static void Main()
+		{
+			Application.Run(new UFE30_ImageDemo());
+		}
+	}
+}
