@@ -129,7 +129,7 @@ namespace Suprema
 				if (energy > MIN_ENERGY * (x1 - x0) * (y1 - y0) && coherence > MIN_COHERENCE)
 				{
 					// The ridges run across the mean gradient, a quarter turn from it.
-					double degrees = (Math.Atan2(2 * gxy, gxx - gyy) * 90 / Math.PI + 90 + 180) % 180;
+					double degrees = (Math.Atan2(2 * gxy, gxx - gyy) * 90 / Math.PI + 90) % 180;
 					direction = (byte)(Math.Round(degrees) % 180 + 1);
 					ridgeBlocks++;
 					coherenceSum += coherence;

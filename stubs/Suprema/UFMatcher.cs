@@ -37,7 +37,7 @@ namespace Suprema
 					continue;
 				}
 				ridgeBlocks++;
-				int difference = Math.Abs(template1[i] - template2[i]) % 180;
+				int difference = Math.Abs(template1[i] - template2[i]);
 				if (template1[i] != 0 && template2[i] != 0 && Math.Min(difference, 180 - difference) <= MAX_ANGLE)
 				{
 					agreeing++;
