@@ -25,8 +25,8 @@ Partial Public Class UFE30_ImageDemo
     ''' error it logs the reason and returns False, so callers need not log again.
     ''' </summary>
     Public Function ExtractTemplate(ByRef Extractor As UFExtractor, ByRef Template As Byte(), ByRef TemplateSize As Integer) As Boolean
-        Dim Fmd As Byte() = Nothing
-        Dim FmdSize As Integer
+        Dim Image As Byte() = Nothing
+        Dim Quality As Integer
         Dim Width As Integer
         Dim Height As Integer
         Dim OFDlg As OpenFileDialog
@@ -52,7 +52,7 @@ Partial Public Class UFE30_ImageDemo
         Else
 
             ' Load image from the selected image file
-            Result = UFExtractor.LoadImageFromBMPFile(OFDlg.FileName, Fmd, Width, Height)
+            Result = UFExtractor.LoadImageFromBMPFile(OFDlg.FileName, Image, Width, Height)
 
             If Result = UFE_STATUS.UFE_OK Then
 
@@ -67,7 +67,7 @@ Partial Public Class UFE30_ImageDemo
             End If
 
             ' Extract template from the image
-            Result = Extractor.Extract(Fmd, Width, Height, 500, Template, TemplateSize, FmdSize)
+            Result = Extractor.Extract(Image, Width, Height, 500, Template, TemplateSize, Quality)
 
             If Result <> UFE_STATUS.UFE_OK Then
                 UFExtractor.GetErrorString(Result, m_strError)
